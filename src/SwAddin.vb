@@ -502,16 +502,16 @@ Partial Public Class SwAddin
         docHandler = Nothing
     End Sub
 
-    Public Function SldWorks_ActiveDocChangeNotify() As Integer
+    Public Function SldWorks_ActiveDocChangeNotify() As Integer Handles swEvents.ActiveDocChangeNotify
     End Function
-    Public Function SldWorks_DocumentLoadNotify2(ByVal docTitle As String, ByVal docPath As String) As Integer
+    Public Function SldWorks_DocumentLoadNotify2(ByVal docTitle As String, ByVal docPath As String) As Integer Handles swEvents.DocumentLoadNotify2
     End Function
-    Public Function SldWorks_FileNewNotify2(ByVal newDoc As Object, ByVal doctype As Integer, ByVal templateName As String) As Integer
+    Public Function SldWorks_FileNewNotify2(ByVal newDoc As Object, ByVal doctype As Integer, ByVal templateName As String) As Integer Handles swEvents.FileNewNotify2
         AttachEventsToAllDocuments()
     End Function
-    Public Function SldWorks_ActiveModelDocChangeNotify() As Integer
+    Public Function SldWorks_ActiveModelDocChangeNotify() As Integer Handles swEvents.ActiveModelDocChangeNotify
     End Function
-    Public Function SldWorks_FileOpenPostNotify(ByVal FileName As String) As Integer
+    Public Function SldWorks_FileOpenPostNotify(ByVal FileName As String) As Integer Handles swEvents.FileOpenPostNotify
         AttachEventsToAllDocuments()
     End Function
 

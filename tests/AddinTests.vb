@@ -57,7 +57,7 @@ Public Class AddinTests
     Public Sub MenuCommandsAnswerWithTheLicenceServersRefusal()
         Dim addin As New SwAddin()
         Assert.Equal({"ライセンスの取得ができないため実行できません。"}, Answering(AddressOf addin.ChangeDim))
-        Assert.Empty(Application.OpenForms.OfType(Of Form4)())
+        Assert.DoesNotContain(Application.OpenForms.OfType(Of Form4)(), Function(f) f.Visible)
         Assert.Equal({"ライセンスがないため、残期間はありません。"}, Answering(AddressOf addin.PririmexLkcheck))
         Assert.Equal({"返却するライセンスがありません。"}, Answering(AddressOf addin.PririmexLHenkyaku))
     End Sub

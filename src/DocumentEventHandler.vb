@@ -5,12 +5,11 @@ Imports SolidWorks.Interop.sldworks
 ''' itself and the document leaves the add-in's OpenDocumentsTable.
 ''' </summary>
 Public MustInherit Class DocumentEventHandler
-    Protected iSwApp As SldWorks
     Protected userAddin As SwAddin
     Protected document As ModelDoc2
 
+    ''' <param name="app">the host application; the handlers need only the document</param>
     Public Sub Init(ByVal app As SldWorks, ByVal addin As SwAddin, ByVal model As ModelDoc2)
-        iSwApp = app
         userAddin = addin
         document = model
     End Sub

@@ -774,7 +774,7 @@ Partial Public Class Form4
     End Sub
 
 
-    Private Sub DataGridView1_CellValidated(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles DataGridView1.CellValidated
+    Private Sub DataGridView1_CellValidated(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs) Handles DataGridView1.CellValidated, DataGridView1.CellEndEdit
         Try
             Dim dgv As DataGridView = CType(sender, DataGridView)
 

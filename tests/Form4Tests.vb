@@ -120,16 +120,13 @@ Public Class Form4Tests
         Assert.Equal({"D1@Boss-Extrude1@Part1"}, Selected())
     End Sub
 
-    ''' <summary>Types text into the value cell of that row and ends the edit. Windows Forms raises
-    ''' CellValidated after it commits the text; Mono's DataGridView raises it before, so it is raised
-    ''' again here, in Windows Forms' place.</summary>
+    ''' <summary>Types text into the value cell of that row and ends the edit.</summary>
     Private Shared Sub Enter(ByVal editor As Form4, ByVal row As Integer, ByVal text As String)
         Dim grid As DataGridView = editor.DataGridView1
         grid.CurrentCell = grid.Rows(row).Cells(2)
         grid.BeginEdit(True)
         grid.EditingControl.Text = text
         grid.EndEdit()
-        Raise(grid, "OnCellValidated", New DataGridViewCellEventArgs(2, row))
     End Sub
 
     <Fact>

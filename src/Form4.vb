@@ -381,7 +381,7 @@ Partial Public Class Form4
                                 If CheckError(IntChgDimErr, ReturnMsg) = True Then
                                     Exit While
                                 Else
-                                    If DimeFullName = "HoleWzd" Then
+                                    If FeatureType = "HoleWzd" Then
 
                                         ErrArray.Add( _
                                         "寸法名：" & DimeName & _
@@ -423,6 +423,7 @@ Partial Public Class Form4
                 MessageBox.Show(ErrMsgStr, "モデル寸法一括編集", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "モデル寸法一括編集", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
 
         Dim RebuildStatus As Boolean = False
@@ -820,6 +821,7 @@ Partial Public Class Form4
         ' The value column's editor gets the key filter that limits decimal points.
         If DataGridView1.CurrentCell.ColumnIndex = 2 And Not e.Control Is Nothing Then
             Dim tb As TextBox = CType(e.Control, TextBox)
+            RemoveHandler tb.KeyPress, AddressOf TextBoxValue_KeyPress
             AddHandler tb.KeyPress, AddressOf TextBoxValue_KeyPress
         End If
 

@@ -199,6 +199,7 @@ Partial Public Class SwAddin
                 sDatemin = CDate(Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss")) - dKitDate
                 '２重起動とみなす
                 If sDatemin.TotalSeconds >= 0.5 And sDatemin.TotalSeconds <= 30 Then
+                    DetachEventHandlers()
                     Return False
                 End If
             End If
@@ -223,11 +224,13 @@ Partial Public Class SwAddin
                 key = Registry.CurrentUser.CreateSubKey(PririmexRegKey)
                 key.SetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))
             End If
+            DetachEventHandlers()
             Return False
         End If
 
 
         If MTimeCheck.LicCheck(True) = False Then
+            DetachEventHandlers()
             Return False
         End If
 
@@ -301,11 +304,12 @@ Partial Public Class SwAddin
             If WoDir <> "" Then
                 If Dir(WoDir & "\PririmexSWCKit.dll") <> "" Then
                     Ckit.g_AddinMenuSW = 0
-                    Return True
                 End If
             End If
-            iSwApp.RemoveMenu(swDocumentTypes_e.swDocNONE, "ライセンス返却@ｺﾚｸｼｮﾝｷｯﾄ", "")
-            iSwApp.RemoveMenu(swDocumentTypes_e.swDocNONE, "残期間表示@ｺﾚｸｼｮﾝｷｯﾄ", "")
+            If Ckit.g_AddinMenuSW = 1 Then
+                iSwApp.RemoveMenu(swDocumentTypes_e.swDocNONE, "ライセンス返却@ｺﾚｸｼｮﾝｷｯﾄ", "")
+                iSwApp.RemoveMenu(swDocumentTypes_e.swDocNONE, "残期間表示@ｺﾚｸｼｮﾝｷｯﾄ", "")
+            End If
         End If
 
         DetachEventHandlers()

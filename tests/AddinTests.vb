@@ -62,10 +62,12 @@ Public Class AddinTests
         Assert.Equal({"返却するライセンスがありません。"}, Answering(AddressOf addin.PririmexLHenkyaku))
     End Sub
 
-    ''' <summary>The host loads the add-in; its licence check refuses, and what it set up before stays.</summary>
+    ''' <summary>The host loads the add-in and its licence check refuses; behind the check, the events are
+    ''' attached as a licensed connection leaves them.</summary>
     Private Function Connect(ByVal app As SldWorks) As SwAddin
         Dim addin As New SwAddin()
         Answering(Sub() addin.ConnectToSW(app, 1))
+        addin.AttachEventHandlers()
         Return addin
     End Function
 

@@ -199,6 +199,7 @@ Partial Public Class SwAddin
                 sDatemin = CDate(Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss")) - dKitDate
                 '２重起動とみなす
                 If sDatemin.TotalSeconds >= 0.5 And sDatemin.TotalSeconds <= 30 Then
+                    Regkey.Close()
                     DetachEventHandlers()
                     Return False
                 End If
@@ -218,11 +219,13 @@ Partial Public Class SwAddin
             If Not Regkey Is Nothing Then
                 '２重起動ケアメッセージを表示しないようにレジストリにセット
                 Regkey.SetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))
+                Regkey.Close()
             Else
                 '２重起動ケアメッセージを表示しないようにレジストリにセット
                 Dim key As Microsoft.Win32.RegistryKey
                 key = Registry.CurrentUser.CreateSubKey(PririmexRegKey)
                 key.SetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))
+                key.Close()
             End If
             DetachEventHandlers()
             Return False
@@ -287,6 +290,7 @@ Partial Public Class SwAddin
                 End If
             End If
         End If
+        Regkey1.Close()
 
         Return True
     End Function
@@ -301,6 +305,7 @@ Partial Public Class SwAddin
             Dim Regkey1 As Microsoft.Win32.RegistryKey
             Regkey1 = Registry.CurrentUser.OpenSubKey("Software\CKIT\BTKIT0010100SWCK2010", True)
             WoDir = Regkey1.GetValue("06", "")
+            Regkey1.Close()
             If WoDir <> "" Then
                 If Dir(WoDir & "\PririmexSWCKit.dll") <> "" Then
                     Ckit.g_AddinMenuSW = 0

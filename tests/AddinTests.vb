@@ -35,11 +35,10 @@ Public Class AddinTests
         Assert.Contains("SolidWorks2025は、未対応バージョンのため、組込を中止します。", Assert.Single(texts))
 
         ' The time of that message is in the registry: another unsupported start within 30 seconds is silent.
-        Dim key As RegistryKey = Registry.CurrentUser.OpenSubKey(CkitKey, True)
-        key.SetValue("99", Format(Now.AddSeconds(-5), "yyyy'/'MM'/'dd HH':'mm':'ss"))
+        Registry.CurrentUser.OpenSubKey(CkitKey, True).SetValue("99", Format(Now.AddSeconds(-5), "yyyy'/'MM'/'dd HH':'mm':'ss"))
         Assert.Empty(Answering(Sub() Assert.False(New SwAddin().ConnectToSW(OpenPart("29.0.0"), 1))))
 
-        key.SetValue("99", Format(Now.AddSeconds(-31), "yyyy'/'MM'/'dd HH':'mm':'ss"))
+        Registry.CurrentUser.OpenSubKey(CkitKey, True).SetValue("99", Format(Now.AddSeconds(-31), "yyyy'/'MM'/'dd HH':'mm':'ss"))
         texts = Answering(Sub() Assert.False(New SwAddin().ConnectToSW(OpenPart("29.0.0"), 1)))
         Assert.EndsWith(vbCr & vbCr & "未対応バージョンのため、組込を中止します。", Assert.Single(texts))
     End Sub

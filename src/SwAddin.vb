@@ -160,7 +160,7 @@ Partial Public Class SwAddin
         'Setup callbacks
         iSwApp.SetAddinCallbackInfo(0, Me, addinID)
 
-        SwEventPtr = CType(iSwApp, SldWorks)
+        SwEventPtr = iSwApp
 
         'Setup the Event Handlers
         openDocs = New Hashtable
@@ -238,7 +238,7 @@ Partial Public Class SwAddin
         End If
 
         'Pririmex-モデル寸法一括編集 2019/7/4
-        iSwApp.AddMenuItem3(1, addinID, "モデル寸法一括編集@ﾕｰﾃｨﾘﾃｨ", 0, "ChangeDim", "ChangeDimEnable", "モデル寸法一括編集", "")
+        iSwApp.AddMenuItem3(swDocumentTypes_e.swDocPART, addinID, "モデル寸法一括編集@ﾕｰﾃｨﾘﾃｨ", 0, "ChangeDim", "ChangeDimEnable", "モデル寸法一括編集", "")
         '************************************************************************************************
         'Pririmex-モデル寸法一括編集 2019/07/04
         '************************************************************************************************
@@ -296,7 +296,7 @@ Partial Public Class SwAddin
     End Function
 
     Public Function DisconnectFromSW() As Boolean Implements SolidWorks.Interop.swpublished.SwAddin.DisconnectFromSW
-        iSwApp.RemoveMenu(1, "モデル寸法一括編集@ﾕｰﾃｨﾘﾃｨ", "")
+        iSwApp.RemoveMenu(swDocumentTypes_e.swDocPART, "モデル寸法一括編集@ﾕｰﾃｨﾘﾃｨ", "")
 
         ' The licence menus are removed only if this add-in added them. If the other kit's dll
         ' is present, the shared menus are left in place.

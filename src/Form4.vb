@@ -83,7 +83,7 @@ Partial Public Class Form4
         Dim idx As Integer = 0
 
         ' 二重取得回避のためブロック
-        Dim ProcCount As Integer = Process.ProcessStop("SLDWORKS")
+        Dim ProcCount As Integer = Process.ProcessCount("SLDWORKS")
         ' The form continues only when the returned count is exactly 1. A count of zero or more
         ' than one closes the form.
         If ProcCount > 1 Or ProcCount <= 0 Then

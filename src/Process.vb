@@ -6,7 +6,7 @@ Public Module Process
     ''' <summary>
     ''' Returns how many processes of that name are running, such as SLDWORKS for the host.
     ''' </summary>
-    Public Function ProcessStop(ByVal name As String) As Integer
+    Public Function ProcessCount(ByVal name As String) As Integer
         Return System.Diagnostics.Process.GetProcessesByName(name).Length
     End Function
 

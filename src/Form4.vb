@@ -79,9 +79,6 @@ Partial Public Class Form4
 
     Private Sub Form4_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        '変数の定義＆初期化
-        Dim idx As Integer = 0
-
         ' 二重取得回避のためブロック
         Dim ProcCount As Integer = Process.ProcessCount("SLDWORKS")
         ' The form continues only when the returned count is exactly 1. A count of zero or more
@@ -105,13 +102,13 @@ Partial Public Class Form4
         End If
 
         '設定値の取得
-        idx = GetPrivateProfileInt("ChgDimDefault", "Width1", 110, iniFile) : ColumnHead1 = idx : idx = 0
-        idx = GetPrivateProfileInt("ChgDimDefault", "Width2", 110, iniFile) : ColumnHead2 = idx : idx = 0
-        idx = GetPrivateProfileInt("ChgDimDefault", "Width3", 115, iniFile) : ColumnHead3 = idx : idx = 0
-        idx = GetPrivateProfileInt("ChgDimDefault", "Left", 50, iniFile) : Loc_X = idx : idx = 0
-        idx = GetPrivateProfileInt("ChgDimDefault", "Top", 50, iniFile) : Loc_Y = idx : idx = 0
-        idx = GetPrivateProfileInt("ChgDimDefault", "frmWidth", 380, iniFile) : Loc_Width = idx : idx = 0
-        idx = GetPrivateProfileInt("ChgDimDefault", "frmHeight", 400, iniFile) : Loc_Height = idx : idx = 0
+        ColumnHead1 = GetPrivateProfileInt("ChgDimDefault", "Width1", 110, iniFile)
+        ColumnHead2 = GetPrivateProfileInt("ChgDimDefault", "Width2", 110, iniFile)
+        ColumnHead3 = GetPrivateProfileInt("ChgDimDefault", "Width3", 115, iniFile)
+        Loc_X = GetPrivateProfileInt("ChgDimDefault", "Left", 50, iniFile)
+        Loc_Y = GetPrivateProfileInt("ChgDimDefault", "Top", 50, iniFile)
+        Loc_Width = GetPrivateProfileInt("ChgDimDefault", "frmWidth", 380, iniFile)
+        Loc_Height = GetPrivateProfileInt("ChgDimDefault", "frmHeight", 400, iniFile)
 
         'フォームサイズの取得と最前面規定
         With Me
@@ -173,10 +170,6 @@ Partial Public Class Form4
             Dim DimName As String = Nothing
             Dim DimValue As Double
             Dim DimSelname As String = Nothing
-            Dim LP As Integer = Nothing
-            LP = 0
-            Dim FeatInpSketch As String = Nothing
-            Dim DimFeat As String = Nothing
             Dim num As Long = 0
 
             swFeat = swModel.FirstFeature()
@@ -275,7 +268,6 @@ Partial Public Class Form4
         WritePrivateProfileString("ChgDimDefault", "frmWidth", Me.Width, iniFile)
         WritePrivateProfileString("ChgDimDefault", "frmHeight", Me.Height, iniFile)
 
-        resp = 0
         ' The default button is No, so pressing Enter does not apply changes.
         resp = MessageBox.Show("編集内容をモデルに反映しますか？", _
                                         "モデル寸法一括編集", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
@@ -418,18 +410,16 @@ Partial Public Class Form4
             Next i
 
             ' Failure messages are shown once, after every row has been tried.
-            If ErrMsgStr Is Nothing Then
-            Else
+            If ErrMsgStr IsNot Nothing Then
                 MessageBox.Show(ErrMsgStr, "モデル寸法一括編集", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
         Catch ex As Exception
             MessageBox.Show(ex.Message, "モデル寸法一括編集", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
 
-        Dim RebuildStatus As Boolean = False
         ' A single rebuild runs after all values are set. It runs even when some changes failed or
         ' the loop threw, and the form then closes.
-        RebuildStatus = swModel.EditRebuild3
+        swModel.EditRebuild3()
         swModel.ClearSelection()
         Call Me.Close()
 
@@ -564,8 +554,6 @@ Partial Public Class Form4
             CheckSubFeat = True
         End If
 
-        CheckSubFeat = CheckSubFeat
-
     End Function
 
     ''' <summary>
@@ -664,11 +652,7 @@ Partial Public Class Form4
 
             '選択行の寸法@フィーチャー名セット
             Dim FeatureDimeName As String = Nothing
-            Dim IsSelectFlag As Boolean = False
-            FeatureDimeName = Nothing
-            Dim SelectFeatureTypes As String = Nothing
-
-            SelectFeatureTypes = CheckSelectType(FeatureTypes)
+            Dim SelectFeatureTypes As String = CheckSelectType(FeatureTypes)
 
             '全寸法選択解除
             If SelectFeatureTypes = "" Then
@@ -678,9 +662,9 @@ Partial Public Class Form4
             swModel.ClearSelection()
 
             If FeatureTypes = "HoleWzd" Then
-                IsSelectFlag = swModel.Extension.SelectByID2(HoleWzdSketchName, SelectFeatureTypes, 0.0#, 0.0#, 0.0#, False, 0, Nothing, 0)
+                swModel.Extension.SelectByID2(HoleWzdSketchName, SelectFeatureTypes, 0.0#, 0.0#, 0.0#, False, 0, Nothing, 0)
             Else
-                IsSelectFlag = swModel.Extension.SelectByID2(FeatureNames, SelectFeatureTypes, 0.0#, 0.0#, 0.0#, False, 0, Nothing, 0)
+                swModel.Extension.SelectByID2(FeatureNames, SelectFeatureTypes, 0.0#, 0.0#, 0.0#, False, 0, Nothing, 0)
             End If
 
             ' Uses the selection manager captured at load. If nothing was selected, swFeat is
@@ -765,13 +749,6 @@ Partial Public Class Form4
 
         '編集前の値を保持する
         mojicheck = dgv.CurrentCell.Value
-
-        If dgv.Columns(e.ColumnIndex).Name = "DimValue" Then
-            Exit Sub
-        Else
-
-            Exit Sub
-        End If
     End Sub
 
 
@@ -779,16 +756,11 @@ Partial Public Class Form4
         Try
             Dim dgv As DataGridView = CType(sender, DataGridView)
 
-            Dim strLen As Long
-            strLen = 0
-            strLen = Len(dgv.CurrentCell.Value)
+            Dim strLen As Long = Len(dgv.CurrentCell.Value)
 
-            Dim ChkStr As String = Nothing
-            ChkStr = Nothing
-            ChkStr = dgv.CurrentCell.Value
+            Dim ChkStr As String = dgv.CurrentCell.Value
 
-            Dim NumCount As Long
-            NumCount = 0
+            Dim NumCount As Long = 0
 
             If dgv.Columns(e.ColumnIndex).Name = "DimValue" Then
                 Dim sa As Long
@@ -808,7 +780,6 @@ Partial Public Class Form4
                 If NumCount >= 1 Or dgv.CurrentCell.Value = "" Or dgv.CurrentCell.Value = "-" Or dgv.CurrentCell.Value = "--" Or dgv.CurrentCell.Value = "." Then
                     dgv.CancelEdit()
                     dgv.CurrentCell.Value = mojicheck
-                    NumCount = 0
                 End If
             End If
 

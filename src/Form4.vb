@@ -296,7 +296,7 @@ Partial Public Class Form4
         Catch ex As Exception
         End Try
 
-        Dim DimeFullName As String = Nothing
+        Dim DimeFeatureName As String = Nothing
         Dim DimeName As String = Nothing
         Dim FeatureType As String = Nothing
         Dim IsSelectFeat As Boolean = False
@@ -328,7 +328,7 @@ Partial Public Class Form4
                 ' Only rows whose value differs from the one read at load are applied. Unchanged
                 ' rows skip selection and SetValue3 entirely.
                 If ChangeVal <> hItems(ArrayCnt) Then
-                    DimeFullName = DataGridView1.Rows(i).Cells(1).Value
+                    DimeFeatureName = DataGridView1.Rows(i).Cells(1).Value
                     DimeName = DataGridView1.Rows(i).Cells(0).Value
                     FeatureType = DataGridView1.Rows(i).Cells(3).Value
 
@@ -342,7 +342,7 @@ Partial Public Class Form4
                     If FeatureType = "HoleWzd" Then
                         IsSelectFeat = swModel.Extension.SelectByID2(HoleWzdSketchName, FeatTypes, 0.0#, 0.0#, 0.0#, False, 0, Nothing, 0)
                     Else
-                        IsSelectFeat = swModel.Extension.SelectByID2(DimeFullName, FeatTypes, 0.0#, 0.0#, 0.0#, False, 0, Nothing, 0)
+                        IsSelectFeat = swModel.Extension.SelectByID2(DimeFeatureName, FeatTypes, 0.0#, 0.0#, 0.0#, False, 0, Nothing, 0)
                     End If
                     swSelMgr = swModel.SelectionManager
 
@@ -362,7 +362,7 @@ Partial Public Class Form4
                             SecPos = InStr(Mid(swDim.FullName, FirstPos, Len(swDim.FullName) - FirstPos), "@")
                             FeatName = Mid(swDim.FullName, 1, FirstPos - 1 + SecPos - 1)
 
-                            If FeatName = ForSelectDim & "@" & HoleWzdSketchName Or FeatName = ForSelectDim & "@" & DimeFullName Then
+                            If FeatName = ForSelectDim & "@" & HoleWzdSketchName Or FeatName = ForSelectDim & "@" & DimeFeatureName Then
                                 ChangeReportMsg.Add(FeatName & " = " & hItems(TotalEmptyCnt) & "  ⇒  " & ChangeVal)
                                 ReportMsgStr = String.Join(vbCrLf, CType(ChangeReportMsg.ToArray(GetType(System.String)), String()))
                                 IntChgDimErr = swDim.SetValue3(ChangeVal, swSaveAsOptions_e.swSaveAsOptions_Silent, ConfigName)
@@ -386,7 +386,7 @@ Partial Public Class Form4
                                         ErrArray.Add( _
                                         "寸法名：" & DimeName & _
                                         vbCrLf & _
-                                        "フィーチャー名：" & DimeFullName & " = " & ChangeVal & _
+                                        "フィーチャー名：" & DimeFeatureName & " = " & ChangeVal & _
                                         vbCrLf & _
                                         " エラー：" & ReturnMsg)
 

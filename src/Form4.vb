@@ -365,7 +365,7 @@ Partial Public Class Form4
                             If FeatName = ForSelectDim & "@" & HoleWzdSketchName Or FeatName = ForSelectDim & "@" & DimeFeatureName Then
                                 ChangeReportMsg.Add(FeatName & " = " & hItems(TotalEmptyCnt) & "  ⇒  " & ChangeVal)
                                 ReportMsgStr = String.Join(vbCrLf, CType(ChangeReportMsg.ToArray(GetType(System.String)), String()))
-                                IntChgDimErr = swDim.SetValue3(ChangeVal, swSaveAsOptions_e.swSaveAsOptions_Silent, ConfigName)
+                                IntChgDimErr = swDim.SetValue3(ChangeVal, swSetValueInConfiguration_e.swSetValue_InThisConfiguration, ConfigName)
 
                                 ' Both success and failure leave the loop, so at most one
                                 ' dimension is set per row. Failures are collected and shown

@@ -14,8 +14,8 @@ Namespace SolidWorks.Interop.swconst
         swToolbarItem = 2
     End Enum
 
-    Public Enum swSaveAsOptions_e
-        swSaveAsOptions_Silent = 1
+    Public Enum swSetValueInConfiguration_e
+        swSetValue_InThisConfiguration = 1
     End Enum
 
 End Namespace
